@@ -316,6 +316,10 @@ Partial Public Class ABComTCPe
 
     End Sub
 
+    Private Sub UserControl_Initialize()
+        SetupABDriver()
+    End Sub
+
     Private Function ReadModRegsTCP_rtu(ByRef slave As Short, ByRef Add As Object, ByRef NumOfRegs As Short) As Short
 
     End Function
