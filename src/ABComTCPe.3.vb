@@ -173,9 +173,11 @@ Partial Public Class ABComTCPe
 		buff_size = 28
 		
 		' Send request packet.
+		If m_TriggerSendRecMessageEvent Then RaiseEvent CommSendBytes(buffer2, buff_size)
 		My.Forms.tcpip.clientSendData(buffer2, buff_size)
 		
 		tmptxt = My.Forms.tcpip.clientReadSyncModConnection(buffer, bytes_rcvd)
+		If m_TriggerSendRecMessageEvent Then RaiseEvent CommRecBytes(buffer, bytes_rcvd)
 		
 		SessionHandleBytes(4) = buffer(4)
 		SessionHandleBytes(5) = buffer(5)
@@ -403,11 +405,20 @@ Partial Public Class ABComTCPe
             Dim bstr(500) As Byte
             Dim FromCommTestData(500) As Byte
             tstr = My.Forms.tcpip.clientReadSyncMod(bstr, tmpsht, m_CommWaitTimeout)
+            If tstr = "" Then
+                RespStatus = GOODRESP
+                If m_TriggerSendRecMessageEvent Then RaiseEvent CommRecBytes(bstr, tmpsht)
+            Else
+                RespStatus = ERRORTIMEOUT
+            End If
+            ErrorStr = tstr
 
             ReadLockOut = False
             Rdone = -1
 
         Catch ex As Exception
+            RespStatus = ERRORSTATUS
+            ErrorStr = ex.Message
         End Try
 
     End Function
@@ -705,6 +716,8 @@ Partial Public Class ABComTCPe
 	End Function
 	
 	Public Sub EventComComplete()
+		RaiseEvent CommComplete(CModData, MOD_FUNC, RespExpectedRetQuan)
+		RaiseEvent CommCompleteEx(CModData, MOD_FUNC, RespExpectedRetQuan, ErrorStr, RespStatus)
 	End Sub
 	
     Private Function ReadPLCValue(ByRef Address As String, ByRef ResponseValue() As Double, Optional ByRef NumOfRegs As Short = 0, Optional ByRef ioType As Short = 0, Optional ByRef IOIdx As Integer = 0) As Short

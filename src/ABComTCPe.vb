@@ -318,6 +318,38 @@ Partial Public Class ABComTCPe
 
     Private Sub UserControl_Initialize()
         SetupABDriver()
+        Timer1.Interval = m_CommWaitTimeout
+        Timer2.Interval = m_CommWaitTimeout
+        Timer3.Interval = m_CommWaitTimeout
+        Timer1.Start()
+        Timer2.Start()
+        Timer3.Start()
+    End Sub
+
+    ' Read watchdog: a transfer outstanding longer than CommWaitTimeout is given up.
+    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        If Rdone = 0 And (Now - RWdoneTimer).TotalMilliseconds > m_CommWaitTimeout Then
+            Rdone = -1
+            Rpending = 0
+        End If
+    End Sub
+
+    ' Write completion: an ended write goes back to idle.
+    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer2.Tick
+        If Wnext = -1 And Rdone = -1 Then
+            Wnext = 0
+            Wdone = -1
+            ReadLockOut = False
+            ModCommComplete = True
+        End If
+    End Sub
+
+    ' Completion report
+    Private Sub Timer3_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer3.Tick
+        If ModCommComplete Then
+            ModCommComplete = False
+            EventComComplete()
+        End If
     End Sub
 
     Private Function ReadModRegsTCP_rtu(ByRef slave As Short, ByRef Add As Object, ByRef NumOfRegs As Short) As Short
@@ -395,6 +427,7 @@ Partial Public Class ABComTCPe
             ' Keeps PubPLCType equal to m_PLCType after Load. ModCom_Load copies it once at
             ' startup.
             PubPLCType = m_PLCType      'Local PLC type
+            RaiseEvent PLCTypeChange()
         End Set
     End Property
 
@@ -436,6 +469,7 @@ Partial Public Class ABComTCPe
                 ' m_PortOpen is already True by then.
                 MSComm2.Open()
             End If
+            RaiseEvent PortOpenChange()
 
         End Set
     End Property

@@ -63,8 +63,14 @@ Public Class ControlTests
         Dim ctl As ABComTCPe = Hosted()
         Dim portChanges As Integer
         Dim settingsChanges As Integer
+        Dim plcTypeChanges As Integer
+        Dim portOpenChanges As Integer
         AddHandler ctl.CommPortChange, Sub() portChanges += 1
         AddHandler ctl.SettingsChange, Sub() settingsChanges += 1
+        AddHandler ctl.PLCTypeChange, Sub() plcTypeChanges += 1
+        AddHandler ctl.PortOpenChange, Sub() portOpenChanges += 1
+        ctl.PLCType = ABComTCPe.EnPLCType.EnSLC500
+        Assert.Equal(1, plcTypeChanges)
         ctl.CommPort = "COM99"
         ctl.CommBaudRate = 19200
         ctl.CommParity = IO.Ports.Parity.Odd
@@ -78,8 +84,11 @@ Public Class ControlTests
         Assert.Equal(1, portChanges)
         Assert.Equal(4, settingsChanges)
 
+        ctl.PortOpen = False
+        Assert.Equal(1, portOpenChanges)
         Assert.ThrowsAny(Of Exception)(Sub() ctl.PortOpen = True)
         Assert.False(ctl.PortOpen)
+        Assert.Equal(1, portOpenChanges)
     End Sub
 
     <Fact>

@@ -38,6 +38,64 @@ Public Class TcpTests
         Assert.Equal({1, &HFFFE, 300}, {Plc.Table("N7:10"), Plc.Table("N7:11"), Plc.Table("N7:12")})
     End Sub
 
+    ' Pumps the form's messages, so the control's timers run, for a few CommWaitTimeouts.
+    Private Shared Sub Pump(ByVal ctl As ABComTCPe)
+        Dim until As Date = Now.AddMilliseconds(4 * ctl.CommWaitTimeout)
+        Do While Now < until
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub GoodWriteReportsComplete()
+        Dim ctl As ABComTCPe = Connected()
+        Dim reports As New List(Of Object())
+        AddHandler ctl.CommCompleteEx, Sub(data, func, quan, errorText, status) reports.Add({data(0), func, errorText, status})
+        ctl.WritePLC("N7:0", -2)
+        Pump(ctl)
+        ctl.TCPClose()
+        Assert.Equal(1, reports.Count)
+        Assert.Equal(New Object() {65534, &HAA, "", -1S}, reports(0))
+        Assert.False(ctl.DataCommBusy)
+    End Sub
+
+    <Fact>
+    Public Sub FailedWriteReportsError()
+        Dim ctl As ABComTCPe = ControlTests.Hosted()
+        Dim statuses As New List(Of Short)
+        AddHandler ctl.CommCompleteEx, Sub(data, func, quan, errorText, status) statuses.Add(status)
+        Assert.Equal(0S, ctl.WritePLC("N7:0", 1))
+        Assert.NotEmpty(ctl.ReadErrors())
+        Pump(ctl)
+        Assert.Equal({98S}, statuses)
+        Assert.False(ctl.DataCommBusy)
+    End Sub
+
+    <Fact>
+    Public Sub SendRecMessageEvents()
+        Dim ctl As ABComTCPe = ControlTests.Hosted()
+        Dim sent As New List(Of Byte())
+        Dim received As New List(Of Byte())
+        AddHandler ctl.CommSendBytes, Sub(frame, count) sent.Add(frame)
+        AddHandler ctl.CommRecBytes, Sub(frame, count) received.Add(frame)
+        ctl.TriggerSendRecMessageEvent = True
+        ctl.IPaddress = "127.0.0.1"
+        ctl.TCPport = Plc.Port
+        ctl.TCPconnect()
+        ctl.WritePLC("N7:0", 5)
+        Assert.Equal(2, sent.Count)
+        Assert.Equal(2, received.Count)
+        Assert.Equal(&HAA, sent(1)(67))
+        Assert.Equal(&H4F, received(1)(28))
+
+        ctl.TriggerSendRecMessageEvent = False
+        ctl.WritePLC("N7:0", 6)
+        ctl.TCPClose()
+        Assert.Equal(2, sent.Count)
+        Assert.Equal(2, received.Count)
+    End Sub
+
     <Fact>
     Public Sub ErrorPaths()
         Dim ctl As ABComTCPe = ControlTests.Hosted()
