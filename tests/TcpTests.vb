@@ -13,12 +13,27 @@ Public Class TcpTests
         Return ctl
     End Function
 
+    ' Pumps the form's messages, so the control's timers run, for a few CommWaitTimeouts.
+    Private Shared Sub Pump(ByVal ctl As ABComTCPe)
+        Dim until As Date = Now.AddMilliseconds(4 * ctl.CommWaitTimeout)
+        Do While Now < until
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
     <Fact>
-    Public Sub WritesWordInSession()
+    Public Sub WritesWordInSessionAndReportsComplete()
         Dim ctl As ABComTCPe = Connected()
+        Dim reports As New List(Of Object())
+        AddHandler ctl.CommCompleteEx, Sub(data, func, quan, errorText, status) reports.Add({data(0), func, errorText, status})
         Assert.Equal(-1S, ctl.WritePLC("N7:0", -2))
+        Pump(ctl)
         ctl.TCPClose()
         Assert.Equal(&HFFFE, Plc.Table("N7:0"))
+        Assert.Equal(1, reports.Count)
+        Assert.Equal(New Object() {65534, &HAA, "", -1S}, reports(0))
+        Assert.False(ctl.DataCommBusy)
     End Sub
 
     <Fact>
@@ -38,30 +53,8 @@ Public Class TcpTests
         Assert.Equal({1, &HFFFE, 300}, {Plc.Table("N7:10"), Plc.Table("N7:11"), Plc.Table("N7:12")})
     End Sub
 
-    ' Pumps the form's messages, so the control's timers run, for a few CommWaitTimeouts.
-    Private Shared Sub Pump(ByVal ctl As ABComTCPe)
-        Dim until As Date = Now.AddMilliseconds(4 * ctl.CommWaitTimeout)
-        Do While Now < until
-            Windows.Forms.Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-    End Sub
-
     <Fact>
-    Public Sub GoodWriteReportsComplete()
-        Dim ctl As ABComTCPe = Connected()
-        Dim reports As New List(Of Object())
-        AddHandler ctl.CommCompleteEx, Sub(data, func, quan, errorText, status) reports.Add({data(0), func, errorText, status})
-        ctl.WritePLC("N7:0", -2)
-        Pump(ctl)
-        ctl.TCPClose()
-        Assert.Equal(1, reports.Count)
-        Assert.Equal(New Object() {65534, &HAA, "", -1S}, reports(0))
-        Assert.False(ctl.DataCommBusy)
-    End Sub
-
-    <Fact>
-    Public Sub FailedWriteReportsError()
+    Public Sub WriteBeforeConnectFailsAndReportsError()
         Dim ctl As ABComTCPe = ControlTests.Hosted()
         Dim statuses As New List(Of Short)
         AddHandler ctl.CommCompleteEx, Sub(data, func, quan, errorText, status) statuses.Add(status)
@@ -97,12 +90,8 @@ Public Class TcpTests
     End Sub
 
     <Fact>
-    Public Sub ErrorPaths()
-        Dim ctl As ABComTCPe = ControlTests.Hosted()
-        Assert.Equal(0S, ctl.WritePLC("N7:0", 1))
-        Assert.False(Plc.Table.ContainsKey("N7:0"))
-
-        ctl = Connected()
+    Public Sub UnknownTagAndClose()
+        Dim ctl As ABComTCPe = Connected()
         Assert.Equal(0S, ctl.WritePLC("NoSuchTag", 1))
         Assert.True(Plc.Connected)
         ctl.TCPClose()
