@@ -50,7 +50,7 @@ Partial Public Class ABComTCPe
 		Dim BitCount As Short
 		Dim AbsVal As Object
 		Dim BitIdx As Short
-		Dim IntPart, Combined, HighPart, LowPart As Integer
+		Dim IntPart As Decimal, Combined, HighPart, LowPart As Integer
 		Dim ExpShort As Short
 		Dim Mantissa As Integer
 		If Dec = 0 Then
@@ -63,7 +63,7 @@ Partial Public Class ABComTCPe
 			ExpVal = ExpShort + 127
 			' Multiplying by 128 shifts the biased exponent up to bit 7 of the high word.
 			ExpVal = ExpVal * 128
-			IntPart = CInt(Int(CDbl(AbsVal)))
+			IntPart = Int(CDbl(AbsVal))
 			Fraction = AbsVal - IntPart
 			Dim Shifted As Object
 			Dim Remainder As Object = Fraction
@@ -75,7 +75,9 @@ Partial Public Class ABComTCPe
 				Mantissa = Mantissa * 2 + Int(CDbl(Remainder))
 				Remainder = Remainder - Int(CDbl(Remainder))
 			Next
-			Shifted = IntPart * 2 ^ BitCount
+			' From 2^24 up the loop does not run and the integer part is shifted right instead,
+			' dropping its low bits, so Combined always has its top set bit at bit 23.
+			Shifted = Int(IntPart * 2 ^ (23 - ExpShort))
 			Combined = Shifted + Mantissa
 			HighPart = Combined And 16711680
 			HighPart = HighPart \ 65536

@@ -978,7 +978,7 @@ Module ABDriver
         Dim ABSAdec As Object
         Dim logb2 As Double
         Dim Intpart As Short
-        Dim Ssintpart As Integer
+        Dim Ssintpart As Decimal
         Dim Sdecpart As Object
         Dim Sbincount As Integer
         Dim Sdplace As Short
@@ -1009,7 +1009,7 @@ Module ABDriver
         ' (1+127)*128 = 16384 = &H4000.
         Sbincount = Sbincount * 128 'convert for HD
 
-        Ssintpart = CInt(Int(CDbl(ABSAdec))) 'get the integer part of number
+        Ssintpart = Int(CDbl(ABSAdec)) 'get the integer part of number
         'sdecpart= decimal part
         Sdecpart = ABSAdec - Ssintpart
         Sdplace = 0
@@ -1023,7 +1023,8 @@ Module ABDriver
         Next i
 
         'Sint1 is int part * 2 ^ number of significant expontn figurs
-        Sint1 = CInt(Ssintpart * (2 ^ Sdplace))
+        ' From 2^24 up the loop does not run and the integer part is shifted right instead.
+        Sint1 = CInt(Int(Ssintpart * (2 ^ (23 - Intpart))))
         Sint1 = Sint1 + Sfrac1
         'i want to get the next octet so take this and the frac part
         'and shift it down then multiply by hex val
