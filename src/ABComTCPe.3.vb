@@ -419,6 +419,8 @@ Partial Public Class ABComTCPe
         Catch ex As Exception
             RespStatus = ERRORSTATUS
             ErrorStr = ex.Message
+            ReadLockOut = False
+            Rdone = -1
         End Try
 
     End Function

@@ -13,9 +13,9 @@ Public Class TcpTests
         Return ctl
     End Function
 
-    ' Pumps the form's messages, so the control's timers run, for a few CommWaitTimeouts.
-    Private Shared Sub Pump(ByVal ctl As ABComTCPe)
-        Dim until As Date = Now.AddMilliseconds(4 * ctl.CommWaitTimeout)
+    ' Pumps the form's messages for two seconds, so the control's timers (500 ms) run.
+    Private Shared Sub Pump()
+        Dim until As Date = Now.AddSeconds(2)
         Do While Now < until
             Windows.Forms.Application.DoEvents()
             Threading.Thread.Sleep(10)
@@ -28,7 +28,7 @@ Public Class TcpTests
         Dim reports As New List(Of Object())
         AddHandler ctl.CommCompleteEx, Sub(data, func, quan, errorText, status) reports.Add({data(0), func, errorText, status})
         Assert.Equal(-1S, ctl.WritePLC("N7:0", -2))
-        Pump(ctl)
+        Pump()
         ctl.TCPClose()
         Assert.Equal(&HFFFE, Plc.Table("N7:0"))
         Assert.Equal(1, reports.Count)
@@ -58,9 +58,11 @@ Public Class TcpTests
         Dim ctl As ABComTCPe = ControlTests.Hosted()
         Dim statuses As New List(Of Short)
         AddHandler ctl.CommCompleteEx, Sub(data, func, quan, errorText, status) statuses.Add(status)
+        ' The failed write must end at once, not wait for Timer1 to give it up.
+        ctl.CommWaitTimeout = 60000
         Assert.Equal(0S, ctl.WritePLC("N7:0", 1))
         Assert.NotEmpty(ctl.ReadErrors())
-        Pump(ctl)
+        Pump()
         Assert.Equal({98S}, statuses)
         Assert.False(ctl.DataCommBusy)
     End Sub
