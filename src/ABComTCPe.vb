@@ -395,13 +395,11 @@ Partial Public Class ABComTCPe
             Return m_CommPort
         End Get
         Set(ByVal value As String)
-            ' The stored name is updated and CommPortChange is raised before the serial port gets
-            ' the name. Handlers still see the old MSComm2.PortName. SerialPort throws if PortName
-            ' is changed while the port is open, which leaves m_CommPort out of step with the
-            ' port.
+            ' The serial port gets the name first: SerialPort throws if PortName is changed while
+            ' the port is open, and then the stored name stays and CommPortChange is not raised.
+            MSComm2.PortName = value
             m_CommPort = value
             RaiseEvent CommPortChange()
-            MSComm2.PortName = m_CommPort
         End Set
     End Property
 
@@ -468,6 +466,8 @@ Partial Public Class ABComTCPe
                 ' SerialPort.Open throws if the port is already open or PortName cannot be opened.
                 ' m_PortOpen is already True by then.
                 MSComm2.Open()
+            Else
+                MSComm2.Close()
             End If
             RaiseEvent PortOpenChange()
 
