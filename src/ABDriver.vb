@@ -85,7 +85,7 @@ Module ABDriver
 
         ' Addresses look like "B3:5/2": type letters, file number, ':', element, optional '.word',
         ' optional '/bit'. That example yields type 3, file 3, element 5, bit 2. The result is 94
-        ' when no type letters lead the string; otherwise it stays -1.
+        ' when no type letters lead the string or the parse fails; otherwise it stays -1.
         ABWordIndex = 0
         ParseAdd = -1
 
@@ -137,12 +137,13 @@ Module ABDriver
             Loop
 
             ' A file number is recorded only when more text follows it; otherwise ABFileNum keeps
-            ' the caller's value.
+            ' the caller's value, and a number that runs to the end is kept as the element.
             If i < FileLength Then
                 allowchri = -1
                 ABFileNum = VB.Val(bstr)
             Else
                 allowchri = 0
+                If i > FileLength Then i = 0
             End If
 
             Tempstr2 = LTrim(VB.Right(LTrim(Tempstr2), FileLength - i))
@@ -298,7 +299,7 @@ Module ABDriver
                     ABMemType = 3
             End Select
         Catch ex As Exception
-
+            ParseAdd = ERRORPARSEADD
         End Try
 
     End Function
@@ -737,7 +738,7 @@ Module ABDriver
     Public Const ERRORTAGNAME As Short = 96
     Public Const ERRORREADLOCKOUT As Short = 95
     ''' <summary>
-    ''' ParseAdd returns this value when no type letters lead the address.
+    ''' ParseAdd returns this value when no type letters lead the address or the parse fails.
     ''' </summary>
     Public Const ERRORPARSEADD As Short = 94
     Public Const ERRABREADPLCWAIT As Short = 93
