@@ -46,7 +46,7 @@ Partial Public Class ABComTCPe
                 RetStrByte(tmpSht) = 0
                 Dim enc As New System.Text.ASCIIEncoding()
                 Dim s As String
-                s = enc.GetString(RetStrByte)
+                s = enc.GetString(RetStrByte, 0, tmpSht)
                 If IsArray(DataValues) Then
                     DataValues(1) = s
                 Else
@@ -545,7 +545,7 @@ Partial Public Class ABComTCPe
 		
 		If MSComm2.IsOpen = False Then
 			MsgBox("Comm port not open")
-			WritePLCString = Er = 123
+			WritePLCString = 123
 			Exit Function
 		End If
 		
