@@ -118,10 +118,7 @@ Partial Public Class ABComTCPe
 
     Dim m_IPaddress As String = "0.0.0.0"
 
-    ''' <summary>
-    ''' The string is converted to Integer when assigned, so this holds the number 2222.
-    ''' </summary>
-    Dim m_TCPport As Integer = "2222"
+    Dim m_TCPport As Integer = 2222
 
     Dim m_PLC_CPU_SlotLocation As Short = 0
 
@@ -269,12 +266,12 @@ Partial Public Class ABComTCPe
     Private Sub ModCom_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' WordOrder is a public field. These values are only set here, so callers reading it
         ' before Load get the type's default values.
-        WordOrder.ioWord = 0
-        WordOrder.ioFloatLowByteFirst = 3
-        WordOrder.ioFloatHighByteFirst = 2
-        WordOrder.ioDFloatLowByteFirst = 5
-        WordOrder.ioDFloatHighByteFirst = 4
-        WordOrder.ioString = 6
+        WordOrder.ioWord = enIODataType.ioWord
+        WordOrder.ioFloatLowByteFirst = enIODataType.ioFloatLowByteFirst
+        WordOrder.ioFloatHighByteFirst = enIODataType.ioFloatHighByteFirst
+        WordOrder.ioDFloatLowByteFirst = enIODataType.ioDFloatLowByteFirst
+        WordOrder.ioDFloatHighByteFirst = enIODataType.ioDFloatHighByteFirst
+        WordOrder.ioString = enIODataType.ioString
 
         ' The enum value is narrowed to Short.
         PubPLCType = m_PLCType          'set local variable

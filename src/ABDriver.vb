@@ -110,7 +110,7 @@ Module ABDriver
             Loop
 
             If Len(bstr) < 1 Then
-                ParseAdd = 94
+                ParseAdd = ERRORPARSEADD
                 Exit Function
             Else
                 tempstr = bstr
@@ -251,7 +251,7 @@ Module ABDriver
                     If allowchri Then
                         ParseAdd = -1
                     Else
-                        ParseAdd = 94
+                        ParseAdd = ERRORPARSEADD
                     End If
                 Else
                     ' 99 marks that no bit part followed.
@@ -540,7 +540,7 @@ Module ABDriver
             Else
                 ' The payload sits at indices 1..bytecount, and a trailing value 3 (ETX) is placed
                 ' at bytecount+1 before the CRC is taken.
-                BCCbytes(CShort(bytecount + 1)) = 3 ' x03 Lb
+                BCCbytes(bytecount + 1) = ETX
                 BCCIntNum = Crc.crc_verABVb(BCCbytes, bytecount + 1, ABCRCBytesH, ABCRCBytesL)
                 MakeBCC = Chr(ABCRCBytesH) & Chr(ABCRCBytesL)
             End If
