@@ -427,7 +427,7 @@ Partial Public Class ABComTCPe
 
     Private Overloads Function ABWritePLC(ByRef pstrV As Object, ByRef ABValue As Object, Optional ByRef ReadSize As Object = Nothing, Optional ByRef FloatType As Object = Nothing) As Short
 
-        Dim ABMemType, ABFileNum, ABStartAdd, ABBit, ReadCnt As Integer
+        Dim ABFileNum, ABStartAdd, FloatLow, FloatHigh As Integer
         Dim IOVal(220), MyReadSize As Integer
         Dim FTmp As Single
         Dim WT_Ret, j As Short
@@ -462,22 +462,22 @@ Partial Public Class ABComTCPe
                 m = 1
                 For cnt = 1 To ReadSize Step 1
                     FTmp = ABValue(cnt)
-                    WT_Ret = DecToLongFloat(FTmp, ReadCnt, ABBit)
+                    WT_Ret = DecToLongFloat(FTmp, FloatHigh, FloatLow)
                     If ABDriver.PubPLCType <> EnPLCType.EnPLC5 Then
-                        IOVal(m) = ABBit
-                        IOVal(m + 1) = ReadCnt
+                        IOVal(m) = FloatLow
+                        IOVal(m + 1) = FloatHigh
                     Else
-                        IOVal(m) = ReadCnt
-                        IOVal(m + 1) = ABBit
+                        IOVal(m) = FloatHigh
+                        IOVal(m + 1) = FloatLow
                     End If
                     WriteData = IOVal
                     m = m + 2
                 Next
             Else
                 FTmp = ABValue
-                WT_Ret = DecToLongFloat(FTmp, ReadCnt, ABBit)
-                IOVal(1) = ABBit
-                IOVal(2) = ReadCnt
+                WT_Ret = DecToLongFloat(FTmp, FloatHigh, FloatLow)
+                IOVal(1) = FloatLow
+                IOVal(2) = FloatHigh
                 WriteData = IOVal
             End If
         Else
@@ -609,7 +609,7 @@ Partial Public Class ABComTCPe
 		Dim wk As Integer
 		Dim powval As Short
 		Dim dp As Integer
-		Dim FVal_Renamed1 As Double
+		Dim BitWeight As Double
 		Dim cnt As Short
 		Dim Fk As Single
 		Dim PV As Short
@@ -635,8 +635,8 @@ Partial Public Class ABComTCPe
 			PV = powval - cnt
 			wk = CInt(dp And CLng(2 ^ (7 - cnt)))
 			If wk > 0 Then
-				FVal_Renamed1 = 2 ^ PV
-				Tot = Tot + FVal_Renamed1
+				BitWeight = 2 ^ PV
+				Tot = Tot + BitWeight
 			End If
 		Next 
 		
@@ -644,8 +644,8 @@ Partial Public Class ABComTCPe
 			PV = powval - (cnt + 8)
 			wk = CInt(dlong2 And CLng(2 ^ (15 - cnt)))
 			If wk > 0 Then
-				FVal_Renamed1 = 2 ^ PV
-				Tot = Tot + FVal_Renamed1
+				BitWeight = 2 ^ PV
+				Tot = Tot + BitWeight
 			End If
 		Next 
 		
@@ -776,13 +776,13 @@ Partial Public Class ABComTCPe
 	Private Sub WriteQuePLC(ByRef qBuffAddress As Object, ByRef qBuffValue As Integer)
 	End Sub
 	
-    Private Function TagAddressFromName(ByRef name_Renamed As Object) As Object
+    Private Function TagAddressFromName(ByRef TagName As Object) As Object
 
         ' This function returns a addressing from a software name 
         On Error Resume Next
 
         Dim FNum As Object
-        FNum = ColTagName(name_Renamed)
+        FNum = ColTagName(TagName)
         TagAddressFromName = MESS(FNum).REGAB
 
     End Function
@@ -822,11 +822,11 @@ Partial Public Class ABComTCPe
 		
 	End Function
 	
-    Private Sub IOData(ByRef DataArr() As Object, ByRef Size_Renamed As Short)
+    Private Sub IOData(ByRef DataArr() As Object, ByRef Count As Short)
 
         Dim cnt As Short
 
-        For cnt = 1 To Size_Renamed
+        For cnt = 1 To Count
             DataArr(cnt) = CModData(cnt - 1)
         Next
 

@@ -258,12 +258,12 @@ Partial Public Class ABComTCPe
 
 #End Region
 
-    Private Sub ModCom_InitProperties(ByVal Sender As System.Object, _
+    Private Sub ABComTCPe_InitProperties(ByVal Sender As System.Object, _
                                 ByVal e As System.EventArgs) _
                                 Handles Me.InitProperties
     End Sub
 
-    Private Sub ModCom_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ABComTCPe_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' WordOrder is a public field. These values are only set here, so callers reading it
         ' before Load get the type's default values.
         WordOrder.ioWord = enIODataType.ioWord
@@ -419,7 +419,7 @@ Partial Public Class ABComTCPe
         End Get
         Set(ByVal value As EnPLCType)
             m_PLCType = value
-            ' Keeps PubPLCType equal to m_PLCType after Load. ModCom_Load copies it once at
+            ' Keeps PubPLCType equal to m_PLCType after Load. ABComTCPe_Load copies it once at
             ' startup.
             PubPLCType = m_PLCType      'Local PLC type
             RaiseEvent PLCTypeChange()

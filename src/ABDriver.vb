@@ -179,9 +179,9 @@ Module ABDriver
 
             'XIC and xio bit address
             If XIC Then
-                ' DLE (16) serves as bits per word here, so element 37 gives word 2, bit 5.
-                RetVInt = ABStartAdd \ DLE
-                ABBit = ABStartAdd Mod DLE
+                ' 16 bits per word, so element 37 gives word 2, bit 5.
+                RetVInt = ABStartAdd \ 16
+                ABBit = ABStartAdd Mod 16
                 ABStartAdd = RetVInt
             Else
 
@@ -718,9 +718,6 @@ Module ABDriver
     Public ColTagAddress As New VB.Collection
 
     Public Rdone As Short 'if mod current scan >=rate then done
-    ''' <summary>
-    ''' DLE is also the bits-per-word divisor in ParseAdd's colon-less bit addresses.
-    ''' </summary>
     Public Const DLE As Integer = 16 'allen bradley encoding character
     Public Const STX As Integer = 2
     Public Const ETX As Integer = 3
@@ -764,10 +761,10 @@ Module ABDriver
         '''''''''
         'Broken out of b(i).
         ''''''''
-        Dim WRITE_Renamed As Short
+        Dim WRITE As Short
         Dim REGS As Object
         Dim REGE As Object
-        Dim RATE_Renamed As Short
+        Dim RATE As Short
         Dim quantity As Short
         Dim STRT_OFFSET As Integer
         Dim END_OFFSET As Integer
@@ -978,7 +975,7 @@ Module ABDriver
     Public Function DecToLongFloat(ByRef Dec As Single, ByRef dlong1 As Integer, ByRef dlong2 As Integer) As Short
         Dim ABSAdec As Object
         Dim logb2 As Double
-        Dim Intpart As Short
+        Dim Exponent As Short
         Dim Ssintpart As Decimal
         Dim Sdecpart As Object
         Dim Sbincount As Integer
@@ -1000,13 +997,13 @@ Module ABDriver
         ABSAdec = System.Math.Abs(CDec(Dec))
         'Get the log of the number in binary
         logb2 = Math.Log(CDbl(ABSAdec)) / Math.Log(2)
-        'Intpart=intger var with the log2
-        Intpart = CShort(Int(logb2))
+        'Exponent = integer part of the log2
+        Exponent = CShort(Int(logb2))
 
         'Cal for base 128 format
         'for expon first octet
-        Sbincount = Intpart + 127
-        ' The exponent Intpart+127 is shifted into bits 14-7 of the high word. For 2.0 this gives
+        Sbincount = Exponent + 127
+        ' Exponent+127 is shifted into bits 14-7 of the high word. For 2.0 this gives
         ' (1+127)*128 = 16384 = &H4000.
         Sbincount = Sbincount * 128 'convert for HD
 
@@ -1014,9 +1011,9 @@ Module ABDriver
         'sdecpart= decimal part
         Sdecpart = ABSAdec - Ssintpart
         Sdplace = 0
-        ' This produces 23-Intpart fraction bits, so Sint1 becomes a 24-bit integer with its top
+        ' This produces 23-Exponent fraction bits, so Sint1 becomes a 24-bit integer with its top
         ' set bit at bit 23. Further fraction bits are dropped, not rounded.
-        For i = 1 To 23 - Intpart 'to get 24 significant bits
+        For i = 1 To 23 - Exponent 'to get 24 significant bits
             Sdplace = Sdplace + 1 ' int variabl with exponget
             Sdecpart = Sdecpart * 2.0
             Sfrac1 = Sfrac1 * 2 + Int(CDbl(Sdecpart))  'sfrac1 is next part of mant
@@ -1025,7 +1022,7 @@ Module ABDriver
 
         'Sint1 is int part * 2 ^ number of significant expontn figurs
         ' From 2^24 up the loop does not run and the integer part is shifted right instead.
-        Sint1 = CInt(Int(Ssintpart * (2 ^ (23 - Intpart))))
+        Sint1 = CInt(Int(Ssintpart * (2 ^ (23 - Exponent))))
         Sint1 = Sint1 + Sfrac1
         'i want to get the next octet so take this and the frac part
         'and shift it down then multiply by hex val
