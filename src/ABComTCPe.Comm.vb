@@ -36,7 +36,7 @@ Partial Public Class ABComTCPe
             t = DataValues.GetType()
 
             '    'STRING
-            If DTypCode(0) = &HA0S And DTypCode(1) = 2 Then
+            If DTypCode(0) = &HA0 And DTypCode(1) = 2 Then
                 tmpSht = buffer(75)  ' str length
                 Dim RetStrByte(300) As Byte
 
@@ -55,8 +55,8 @@ Partial Public Class ABComTCPe
             End If
 
             'udint
-            If DTypCode(0) = &HD3S Then
-                tmpULng = CLng(buffer((bytes_rcvd - 1))) * 16777216 + CLng(buffer((bytes_rcvd - 2))) * 65536 + CLng(buffer((bytes_rcvd - 3))) * 256 + CLng(buffer((bytes_rcvd - 4)))
+            If DTypCode(0) = &HD3 Then
+                tmpULng = CLng(buffer(bytes_rcvd - 1)) * 16777216 + CLng(buffer(bytes_rcvd - 2)) * 65536 + CLng(buffer(bytes_rcvd - 3)) * 256 + CLng(buffer(bytes_rcvd - 4))
                 If IsArray(DataValues) Then
                     DataValues(1) = tmpULng
                 Else
@@ -65,10 +65,10 @@ Partial Public Class ABComTCPe
             End If
 
             'BOOLEAN
-            If DTypCode(0) = &HC1S Then
+            If DTypCode(0) = &HC1 Then
                 tmpSht1 = TmpByte(0)
                 tmpSht = TmpByte(1)
-                If tmpSht = &HFFS Then
+                If tmpSht = &HFF Then
                     If IsArray(DataValues) Then
                         DataValues(1) = 1
                     Else
@@ -84,7 +84,7 @@ Partial Public Class ABComTCPe
             End If
 
             'INT
-            If DTypCode(0) = &HC3S Then
+            If DTypCode(0) = &HC3 Then
                 tmpSht1 = TmpByte(0)
                 tmpSht = TmpByte(1)
                 TmpInt = tmpSht * 256 + tmpSht1
@@ -96,10 +96,10 @@ Partial Public Class ABComTCPe
                 End If
             End If
             '  'dint
-            If DTypCode(0) = &HC4S Then
-                tmpSht1 = &H7FS And buffer((bytes_rcvd - 1))
-                TmpLng = CLng(tmpSht1 * 16777216) + CLng(buffer((bytes_rcvd - 2)) * 65536) + buffer((bytes_rcvd - 3)) * 256 + buffer((bytes_rcvd - 4))
-                If buffer((bytes_rcvd - 1)) And &H80 Then TmpLng = TmpLng Or &H80000000
+            If DTypCode(0) = &HC4 Then
+                tmpSht1 = &H7F And buffer(bytes_rcvd - 1)
+                TmpLng = CLng(tmpSht1 * 16777216) + CLng(buffer(bytes_rcvd - 2) * 65536) + buffer(bytes_rcvd - 3) * 256 + buffer(bytes_rcvd - 4)
+                If buffer(bytes_rcvd - 1) And &H80 Then TmpLng = TmpLng Or &H80000000
                 If IsArray(DataValues) Then
                     DataValues(1) = TmpLng
                 Else
@@ -107,12 +107,12 @@ Partial Public Class ABComTCPe
                 End If
             End If
 
-            If DTypCode(0) = &HCAS Then
-                tmpSht1 = buffer((bytes_rcvd - 2))
-                tmpSht = buffer((bytes_rcvd - 1))
+            If DTypCode(0) = &HCA Then
+                tmpSht1 = buffer(bytes_rcvd - 2)
+                tmpSht = buffer(bytes_rcvd - 1)
                 FltHigh = tmpSht * 256 + tmpSht1
-                TmpSsht1 = buffer((bytes_rcvd - 4))
-                TmpSsht = buffer((bytes_rcvd - 3))
+                TmpSsht1 = buffer(bytes_rcvd - 4)
+                TmpSsht = buffer(bytes_rcvd - 3)
                 FltLow = TmpSsht * 256 + TmpSsht1
                 FTmp = LongFloatToDec(FltHigh, FltLow)
                 If IsArray(DataValues) Then
@@ -142,8 +142,8 @@ Partial Public Class ABComTCPe
 		Else
 			xactionID = 1
 		End If
-		buffer2(0) = &H1S
-		buffer2(1) = &H1S 'TICP
+		buffer2(0) = &H1
+		buffer2(1) = &H1 'TICP
 		buffer2(2) = 0
 		buffer2(3) = 0
 		buffer2(4) = 0
@@ -200,8 +200,8 @@ Partial Public Class ABComTCPe
 		Else
 			xactionID = 1
 		End If
-		buffer2(0) = &H65S
-		buffer2(1) = &H0S
+		buffer2(0) = &H65
+		buffer2(1) = &H0
 		buffer2(2) = 4
 		buffer2(3) = 0
 		buffer2(4) = 0
@@ -258,9 +258,9 @@ Partial Public Class ABComTCPe
 		Else
 			xactionID = 1
 		End If
-        buffer2(0) = &H6FS
+        buffer2(0) = &H6F
 
-        buffer2(1) = &H0S
+        buffer2(1) = &H0
 		buffer2(2) = 64
 		buffer2(3) = 0
 		buffer2(4) = SessionHandleBytes(4)
@@ -278,7 +278,7 @@ Partial Public Class ABComTCPe
 		buffer2(16) = 0
 		buffer2(17) = 24
 		buffer2(18) = 29
-		buffer2(19) = &HCES
+		buffer2(19) = &HCE
 		buffer2(20) = 0
 		buffer2(21) = 0
 		buffer2(22) = 0
@@ -295,57 +295,57 @@ Partial Public Class ABComTCPe
 		buffer2(33) = 0
 		buffer2(34) = 0
 		buffer2(35) = 0
-		buffer2(36) = &HB2S
+		buffer2(36) = &HB2
 		buffer2(37) = 0
 		buffer2(38) = 48
 		buffer2(39) = 0
-		buffer2(40) = &H54S
+		buffer2(40) = &H54
 		buffer2(41) = 2
-		buffer2(42) = &H20S
+		buffer2(42) = &H20
 		buffer2(43) = 6
-		buffer2(44) = &H24S
+		buffer2(44) = &H24
 		buffer2(45) = 1
 		buffer2(46) = 7
-		buffer2(47) = &HE8S
+		buffer2(47) = &HE8
 		buffer2(48) = 0
 		buffer2(49) = 0
 		buffer2(50) = 4
-		buffer2(51) = &H80S
-		buffer2(52) = &H80S
-		buffer2(53) = &H68S
+		buffer2(51) = &H80
+		buffer2(52) = &H80
+		buffer2(53) = &H68
 		buffer2(54) = 0
 		buffer2(55) = 23
 		buffer2(56) = 7
-		buffer2(57) = &H22S
+		buffer2(57) = &H22
 		buffer2(58) = 1
 		buffer2(59) = 0
-		buffer2(60) = &HF2S
-		buffer2(61) = &HCS
+		buffer2(60) = &HF2
+		buffer2(61) = &HC
 		buffer2(62) = 2
 		buffer2(63) = 0
 		buffer2(64) = 0
 		buffer2(65) = 0
 		buffer2(66) = 0
 		buffer2(67) = 0
-		buffer2(68) = &HE0S
-		buffer2(69) = &H70S
-		buffer2(70) = &H72S
+		buffer2(68) = &HE0
+		buffer2(69) = &H70
+		buffer2(70) = &H72
 		buffer2(71) = 0
-		buffer2(72) = &HF6S
-		buffer2(73) = &H43S
-		buffer2(74) = &HE0S
-		buffer2(75) = &H70S
-		buffer2(76) = &H72S
+		buffer2(72) = &HF6
+		buffer2(73) = &H43
+		buffer2(74) = &HE0
+		buffer2(75) = &H70
+		buffer2(76) = &H72
 		buffer2(77) = 0
-		buffer2(78) = &HF6S
-		buffer2(79) = &H43S
-		buffer2(80) = &HA3S
+		buffer2(78) = &HF6
+		buffer2(79) = &H43
+		buffer2(80) = &HA3
 		buffer2(81) = 3
 		buffer2(82) = 1
 		buffer2(83) = m_PLC_CPU_SlotLocation
-		buffer2(84) = &H20S
+		buffer2(84) = &H20
 		buffer2(85) = 2
-		buffer2(86) = &H24S
+		buffer2(86) = &H24
 		buffer2(87) = 1
 		buff_size = 88
 		
@@ -617,7 +617,7 @@ Partial Public Class ABComTCPe
 		Dim LpS As Short
 		
 		If dlong1 = 0 And dlong2 = 0 Then
-			LongFloatToDec = CSng(0)
+			LongFloatToDec = 0
 			Exit Function
 		End If
 		
@@ -627,13 +627,13 @@ Partial Public Class ABComTCPe
 		Else
 			LpS = 1
 		End If
-		wk = (dlong1 And &H7F80S) \ 128
+		wk = (dlong1 And &H7F80) \ 128
 		dp = dlong1 And &H7F
 		dp = dp Or &H80
-		powval = CShort(wk - 127)
+		powval = wk - 127
 		For cnt = 0 To 7
 			PV = powval - cnt
-			wk = CInt(dp And CLng(2 ^ (7 - cnt)))
+			wk = dp And 2 ^ (7 - cnt)
 			If wk > 0 Then
 				BitWeight = 2 ^ PV
 				Tot = Tot + BitWeight
@@ -642,7 +642,7 @@ Partial Public Class ABComTCPe
 		
 		For cnt = 0 To 15
 			PV = powval - (cnt + 8)
-			wk = CInt(dlong2 And CLng(2 ^ (15 - cnt)))
+			wk = dlong2 And 2 ^ (15 - cnt)
 			If wk > 0 Then
 				BitWeight = 2 ^ PV
 				Tot = Tot + BitWeight
@@ -751,12 +751,12 @@ Partial Public Class ABComTCPe
         Dim cnt, j As Short
 		
 		
-		j = CShort((quan) / 2 - 2)
+		j = quan / 2 - 2
 		
 		For cnt = 0 To j
 			tmpval = tmpval + num(cnt)
 		Next 
-		MakeLRCBytes = (tmpval * -1) And &HFFS
+		MakeLRCBytes = (tmpval * -1) And &HFF
 		
 	End Function
 	

@@ -195,7 +195,7 @@ Partial Public Class ABComTCPe
 	''' becomes -1.
 	''' </summary>
 	Public Sub LongToSIgnedInt(ByRef Lng1 As Object, ByRef SgnIntr As Integer)
-		If Lng1 > 32767S Then
+		If Lng1 > 32767 Then
 			SgnIntr = Lng1 - 65536
 		Else
 			SgnIntr = Lng1

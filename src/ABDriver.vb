@@ -139,10 +139,10 @@ Module ABDriver
             ' A file number is recorded only when more text follows it; otherwise ABFileNum keeps
             ' the caller's value, and a number that runs to the end is kept as the element.
             If i < FileLength Then
-                allowchri = -1
+                allowchri = True
                 ABFileNum = VB.Val(bstr)
             Else
-                allowchri = 0
+                allowchri = False
                 If i > FileLength Then i = 0
             End If
 
@@ -170,10 +170,10 @@ Module ABDriver
             Loop
 
             If i < FileLength Then
-                allowchri = -1
+                allowchri = True
                 ABStartAdd = VB.Val(bstr)
             Else
-                allowchri = 0
+                allowchri = False
                 ABStartAdd = VB.Val(bstr)
             End If
 
@@ -212,12 +212,12 @@ Module ABDriver
                         Loop
 
                         If i < FileLength Then
-                            allowchri = -1
+                            allowchri = True
                             ' The word index is stored one higher so that 0 still means no word
                             ' was given; "N7:0.3" yields 4.
                             ABWordIndex = VB.Val(bstr) + 1
                         Else
-                            allowchri = 0
+                            allowchri = False
                             ABWordIndex = VB.Val(bstr) + 1
                         End If
 
@@ -244,7 +244,7 @@ Module ABDriver
                             Exit Do
                         End If
                     Loop
-                    allowchri = -1
+                    allowchri = True
 
                     ABBit = VB.Val(bstr)
 
@@ -535,7 +535,7 @@ Module ABDriver
             If CommErrorMode = 1 Then
                 ' This is the two's complement of the low byte of the sum. Bytes summing to &H1A3
                 ' keep &HA3 (163) and give 256-163 = 93.
-                BCCSum = (256 - (BCCSum And &HFF&)) And &HFF&
+                BCCSum = (256 - (BCCSum And &HFF)) And &HFF
                 MakeBCC = Chr(BCCSum)
             Else
                 ' The payload sits at indices 1..bytecount, and a trailing value 3 (ETX) is placed
@@ -584,7 +584,7 @@ Module ABDriver
                 End If
             Next i
 
-            BCCsum = (256 - (BCCsum And &HFF&)) And &HFF&
+            BCCsum = (256 - (BCCsum And &HFF)) And &HFF
 
         Else
             BCCsum = 0
@@ -639,7 +639,7 @@ Module ABDriver
                 BCCsum = BCCsum + msg(i)
             Next i
 
-            BCCsum = (256 - (BCCsum And &HFF&)) And &HFF&
+            BCCsum = (256 - (BCCsum And &HFF)) And &HFF
 
         Else
             BCCsum = 0
@@ -964,7 +964,7 @@ Module ABDriver
 
             Next i
 
-            BCCSum = (256 - (BCCSum And &HFF&)) And &HFF&
+            BCCSum = (256 - (BCCSum And &HFF)) And &HFF
         Else
             BCCSum = 0
         End If
