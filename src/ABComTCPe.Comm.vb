@@ -12,8 +12,7 @@ Partial Public Class ABComTCPe
 
         Dim bytes_rcvd As Short, buffer(500) As Byte ' Buffer for received data.
         Dim DTypCode(2) As Byte
-        Dim bp As Short
-        Dim i, BitVal, TmpInt As Integer
+        Dim i, TmpInt As Integer
         Dim tmpSht, tmpSht1 As Short
         Dim tmptxt As String
         Dim TmpLng As Long
@@ -23,7 +22,6 @@ Partial Public Class ABComTCPe
         Dim FTmp As Single
         Dim tmpEsht As Short
         Dim TmpByte(8) As Byte
-        Dim J As Integer
 
         tmptxt = My.Forms.tcpip.clientReadSyncModConnection(buffer, bytes_rcvd)
         If bytes_rcvd > 1 Then
@@ -131,7 +129,6 @@ Partial Public Class ABComTCPe
 		Dim buffer(500) As Byte
 		Dim buff_size As Short
 		Dim tmptxt As String
-		Dim bigbufSize As Integer
 		Dim buffer2(212) As Byte
 		
 		
@@ -191,7 +188,6 @@ Partial Public Class ABComTCPe
 		Dim buffer(500) As Byte
 		Dim buff_size As Short
 		Dim tmptxt As String
-		Dim bigbufSize As Integer
 		Dim buffer2(212) As Byte
 		'|| TCP level packets (connection based)
 		
@@ -247,7 +243,6 @@ Partial Public Class ABComTCPe
 		Dim buffer(500) As Byte
 		Dim buff_size As Short
 		Dim tmptxt As String
-		Dim bigbufSize As Integer
 		Dim buffer2(212) As Byte
 		
 		
@@ -368,11 +363,8 @@ Partial Public Class ABComTCPe
 
         Dim TIp As Date 'read mod function
         Dim WT_Ret, tmpsht As Short
-        Dim FltTmp As Single
         Dim tstr As String
         Dim Tmp As Object
-        Dim bytes_rcvd As Short ' Count of bytes received
-        Dim buff_size As Short
         Dim qstr As Object
 
         Try
@@ -403,7 +395,6 @@ Partial Public Class ABComTCPe
             WritePLC = WT_Ret
 
             Dim bstr(500) As Byte
-            Dim FromCommTestData(500) As Byte
             tstr = My.Forms.tcpip.clientReadSyncMod(bstr, tmpsht, m_CommWaitTimeout)
             If tstr = "" Then
                 RespStatus = GOODRESP
@@ -428,9 +419,9 @@ Partial Public Class ABComTCPe
     Private Overloads Function ABWritePLC(ByRef pstrV As Object, ByRef ABValue As Object, Optional ByRef ReadSize As Object = Nothing, Optional ByRef FloatType As Object = Nothing) As Short
 
         Dim ABFileNum, ABStartAdd, FloatLow, FloatHigh As Integer
-        Dim IOVal(220), MyReadSize As Integer
+        Dim IOVal(220) As Integer
         Dim FTmp As Single
-        Dim WT_Ret, j As Short
+        Dim WT_Ret As Short
         Dim ABFType As Short
         Dim ABSubEl As Integer
         Dim Dtmp As Double
@@ -528,20 +519,17 @@ Partial Public Class ABComTCPe
 	
 	Private Function WritePLCString(ByRef pstr As String, ByRef WriteValueStr As String, Optional ByRef ReadSize As Short = 0) As Short
 
-        Dim WV, I, j As Integer
+        Dim WV, j As Integer
 		
 		Dim BitVal As Integer
 		Dim BV As Short
 		Dim TmpMem() As Byte
 		Dim cnt As Integer
-		Dim cnt2 As Integer
 		Dim memquan As Integer
 		Dim msgstr As String
 		Dim ad As Short = 6
 		Dim tmpDims() As Object
-		Dim qstr As String
 		Dim WT_ret As Short
-		Dim Er As Short
 		
 		If MSComm2.IsOpen = False Then
 			MsgBox("Comm port not open")
@@ -611,7 +599,6 @@ Partial Public Class ABComTCPe
 		Dim dp As Integer
 		Dim BitWeight As Double
 		Dim cnt As Short
-		Dim Fk As Single
 		Dim PV As Short
 		Dim Tot As Single
 		Dim LpS As Short
@@ -656,7 +643,6 @@ Partial Public Class ABComTCPe
 	
 	Private Function ReadFloatPLC(ByRef addr As Object, ByRef ReadValue As Object, Optional ByRef ReadSize As Object = Nothing) As Short
 
-        Dim tmpData(10) As Object
         Dim WT_Ret As Short
 		
 		If IsNothing(ReadSize) Then ReadSize = 1
@@ -706,10 +692,7 @@ Partial Public Class ABComTCPe
 	Private Function WriteFloatPLC(ByRef pstr As String, ByRef ABValue As Object, Optional ByRef ReadSize As Object = Nothing) As Short
 		
 		
-		Dim tmpData(10) As Object
-		Dim tmpval As Short
 		Dim WT_Ret As Short
-		Dim ReadValue As Object
 		
 		If IsNothing(ReadSize) Then ReadSize = 1
 		
@@ -725,7 +708,6 @@ Partial Public Class ABComTCPe
     Private Function ReadPLCValue(ByRef Address As String, ByRef ResponseValue() As Double, Optional ByRef NumOfRegs As Short = 0, Optional ByRef ioType As Short = 0, Optional ByRef IOIdx As Integer = 0) As Short
 		
 		Dim vLocal As Object
-		Dim vGlobal As Object
 		
 		ReadPLCValue = vLocal
 		

@@ -47,7 +47,6 @@ Partial Public Class ABComTCPe
 		Dim Log2Val As Double
 		Dim ExpVal As Integer
 		Dim Fraction As Object
-		Dim BitCount As Short
 		Dim AbsVal As Object
 		Dim BitIdx As Short
 		Dim IntPart As Decimal, Combined, HighPart, LowPart As Integer
@@ -70,7 +69,6 @@ Partial Public Class ABComTCPe
 			' For magnitudes below 1 the exponent is negative, so this loop runs more than 23
 			' times.
 			For BitIdx = 1 To 23 - ExpShort
-				BitCount = BitCount + 1
 				Remainder = Remainder * 2.0
 				Mantissa = Mantissa * 2 + Int(CDbl(Remainder))
 				Remainder = Remainder - Int(CDbl(Remainder))
@@ -101,7 +99,6 @@ Partial Public Class ABComTCPe
 		Dim Pow8 As Double = 256
 		Dim Pow16 As Double = 65536
 		Dim Pow24 As Double = 16777216
-		Dim MaxSigned As Double = 2147483647
 		Dim Pow32 As Double = 4294967296
 		Dim SignedVal As Double
 		Dim Byte3 As Double = ByteArr(3)
@@ -127,7 +124,6 @@ Partial Public Class ABComTCPe
 		Dim Pow8 As Double = 256
 		Dim Pow16 As Double = 65536
 		Dim Pow24 As Double = 16777216
-		Dim MaxSigned As Double = 2147483647
 		Dim Pow32 As Double = 4294967296
 		Dim Value As Double = LongVar
 		Dim UnsignedVal As Double
@@ -159,10 +155,7 @@ Partial Public Class ABComTCPe
 	''' For example, -1 gives 65535, 65535.
 	''' </summary>
 	Public Sub LongToUInteger(ByRef LongVar As Integer, ByRef UIntegerArr() As Integer, ByRef StartByteIndex As Short)
-		Dim Pow8 As Double = 256
 		Dim Pow16 As Double = 65536
-		Dim Pow24 As Double = 16777216
-		Dim MaxSigned As Double = 2147483647
 		Dim Pow32 As Double = 4294967296
 		Dim Value As Double = LongVar
 		Dim UnsignedVal As Double

@@ -630,7 +630,6 @@ Module ABDriver
         Dim BCCsum As Integer
         Dim i As Short
 
-        Dim BCCbyte(100) As Byte
         If MsgCount > 0 Then
 
             ' msg is read from index 1 here; index 0 and the last two bytes are left out of the
@@ -651,7 +650,6 @@ Module ABDriver
 
 
         Dim BCCsum As Integer
-        Dim BCCbyte(100) As Byte
 
         If MsgCount > 0 Then
             ' The count passed is MsgCount-1, and crch and crcl are passed by reference as in
@@ -885,7 +883,6 @@ Module ABDriver
         Dim PowVa As Double
         Dim BITPow As Short
         Dim ExpSign As Short
-        Dim FpVal As Single
 
         ' dlong1 holds the sign in bit 15, the exponent biased by 127 in bits 14-7, and the top 7
         ' mantissa bits. dlong2 holds the low 16 mantissa bits. So 1.0 is dlong1 = &H3F80, dlong2
@@ -932,7 +929,6 @@ Module ABDriver
             End If
         Next RunCnt
         LongFloatToDecM = LongFloatToDecM * sign
-        FpVal = LongFloatToDecM
 
     End Function
 
@@ -979,7 +975,6 @@ Module ABDriver
         Dim Ssintpart As Decimal
         Dim Sdecpart As Object
         Dim Sbincount As Integer
-        Dim Sdplace As Short
         Dim i As Short
         Dim Sint1 As Integer
         Dim Sradint As Integer
@@ -1010,11 +1005,9 @@ Module ABDriver
         Ssintpart = Int(CDbl(ABSAdec)) 'get the integer part of number
         'sdecpart= decimal part
         Sdecpart = ABSAdec - Ssintpart
-        Sdplace = 0
         ' This produces 23-Exponent fraction bits, so Sint1 becomes a 24-bit integer with its top
         ' set bit at bit 23. Further fraction bits are dropped, not rounded.
         For i = 1 To 23 - Exponent 'to get 24 significant bits
-            Sdplace = Sdplace + 1 ' int variabl with exponget
             Sdecpart = Sdecpart * 2.0
             Sfrac1 = Sfrac1 * 2 + Int(CDbl(Sdecpart))  'sfrac1 is next part of mant
             Sdecpart = Sdecpart - Int(CDbl(Sdecpart))
